@@ -36,7 +36,7 @@ Public Class CAImport
 
     Private ReadOnly Property MsisISAFImportExportNET_ImportFileMask As String Implements SAFPluginNET.ISAFImportExportNET.ImportFileMask
         Get
-            Return UIStrings.SStr(UIStrings.safStrings.str_FileMask_CRA, "", "")
+            Return UIStrings.SStr(UIStrings.safStrings.strCAFileMask, "", "")
         End Get
     End Property
 

@@ -33,9 +33,8 @@ Public Class StoreExport
 
     Private Sub Class_Initialize_Renamed()
         mProperties = VB6Helper.VB6Helper.CreateParams
-        ' The file mask is set once at construction. If the string table has no entry, the
-        ' fallback text "Store balances(*.txt)" with "*.txt" is used.
-        SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.str_ExportFileMaskTypes1, "Store balances(*.txt)", "*.txt")
+        ' The file mask is set once at construction, in the language that CreatePlugin set.
+        SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.strStoreFileMask, "", "")
     End Sub
 
     Public Sub New()

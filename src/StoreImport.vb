@@ -39,7 +39,7 @@ Public Class StoreImport
 
     Private ReadOnly Property ISAFImportExportNET_ImportFileMask() As String Implements ISAFImportExportNET.ImportFileMask
         Get
-            Return SStr(safStrings.str_Files_Filter, "*.txt", "*.csv")
+            Return SStr(safStrings.strStoreFileMask, "", "")
         End Get
     End Property
 
@@ -351,11 +351,11 @@ L6:
         Next
 
         ' This is a second pass because the UPDATE needs lngGRArticleID, and the GRArticle column
-        ' may come after the account or unit columns. Header names are compared as written here,
-        ' not trimmed or unquoted as in the first pass.
+        ' may come after the account or unit columns. Header names are trimmed and unquoted as in
+        ' the first pass.
         ss = ""
         For i = 0 To UBound(mFieldNames)
-            strField = mFieldNames(i)
+            strField = IIf(Left(Trim(mFieldNames(i)), 1) = """" And Right(Trim(mFieldNames(i)), 1) = """", Mid(Trim(mFieldNames(i)), 2, Len(Trim(mFieldNames(i))) - 2), Trim(mFieldNames(i)))
             strtext = FieldValues(i)
             If Not strtext = "" And Not strtext = """""" Then
                 If strField = "StoreAccount" Or strField = "RealAccount" Or strField = "RealExpenseAccount" Or strField = "ExpenseAccount" Or strField = "GRUnit" Then
