@@ -126,7 +126,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                         ServFunctions.SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
                     End If
 
-                    strFilter = "ID IN (" & strFilter & ")"
+                    strFilter = " AND P.IDCPReport IN (" & strFilter & ")"
                 End If
             ElseIf IsNumeric(Selection) Then
                 ' A numeric selection is taken as a report ID and exports all of that report's
@@ -145,7 +145,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                 End With
 
                 ' Mid drops the leading comma, e.g. ",5,9" becomes "5,9".
-                strFilter = " AND D.ID IN (" & Mid(strFilter, 2) & ")"
+                strFilter = " AND P.IDCPReport IN (" & Mid(strFilter, 2) & ")"
             End If
         End If
 
@@ -222,6 +222,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
 
         'Checks new data
         oFile = New IO.StreamWriter(FileName, False, System.Text.Encoding.Default)
+        oFile.NewLine = vbCrLf
         With objRS
             ' An empty result leaves an empty file, clears strEx and sets iExportError, so
             ' Finish reports "nothing exported" rather than an error.
@@ -237,7 +238,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
 
             'Setup UDF headings
             For lngLine = 1 To UBound(astrCols)
-                strLine = strLine + ";""" & astrCols(lngLine) & """"
+                strLine = strLine + ";""CRCapitalAssets." & astrCols(lngLine) & """"
             Next
             oFile.WriteLine(strLine)
 

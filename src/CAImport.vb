@@ -229,7 +229,7 @@ fail:
         Else
             ' The error file takes the input name with .err. It is opened for appending, so
             ' reports from earlier runs are kept.
-            strFileErr = Replace(Replace(FileName, ".txt", ".err"), ".csv", ".err")
+            strFileErr = Path.ChangeExtension(FileName, ".err")
             objErrFile = New StreamWriter(strFileErr, True)
             ' Err.Description is empty when the jump came from a GoTo rather than from a runtime
             ' error.

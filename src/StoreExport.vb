@@ -107,7 +107,7 @@ Public Class StoreExport
                     If i = 1 Then
                         SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
                     End If
-                    Filter = "ID IN (" & Filter & ")"
+                    Filter = " AND R.IDDPInventoryB IN (" & Filter & ")"
                 End If
             Else
                 If IsNumeric(Selection) Then
@@ -124,7 +124,7 @@ Public Class StoreExport
                         Loop
                     End With
                     ' Mid drops the leading comma. For example, ",5,9" becomes "5,9".
-                    Filter = " AND D.ID IN (" & Mid(Filter, 2) & ")"
+                    Filter = " AND R.IDDPInventoryB IN (" & Mid(Filter, 2) & ")"
                 End If
             End If
         End If
@@ -164,6 +164,7 @@ Public Class StoreExport
         ' Encoding.Default is the machine's ANSI code page. A reader must use the same code page
         ' for non-ASCII codes.
         objWriter = New System.IO.StreamWriter(FileName, False, System.Text.Encoding.Default)
+        objWriter.NewLine = vbCrLf
 
         With DPInventoryB
             ' No rows leaves an empty file. Clearing ValMess makes the handler show the "nothing

@@ -31,6 +31,17 @@ Module Program
             End If
         Next
 
+        If words.Count = 0 Then
+            Console.Error.WriteLine(Usage)
+            Return 2
+        End If
+        ' The host opens its database first; a new one gets its tables.
+        Using connect As New SAFConnect(words(0))
+            Return Run(connect, words, language, selection)
+        End Using
+    End Function
+
+    Private Function Run(connect As SAFConnect, words As List(Of String), language As SAFLanguageEnum, selection As Object) As Integer
         Dim library As ISAFPluginNET = New DefaultPlugin
         If words.Count = 2 AndAlso words(1) = "types" Then
             For Each info In library.PluginTypes()
@@ -54,16 +65,14 @@ Module Program
             Return 2
         End If
         import.Callback = New ConsoleCallback
-        Using connect As New SAFConnect(words(0))
-            If words(1) = "import" Then
-                import.ImportData(connect, file)
-            Else
-                ' The host's object of the type that the plug-in serves, e.g. CPReport.
-                Dim info = library.PluginTypes().First(Function(t) t.ClassName.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
-                Dim hostObject = connect.InitObject(info.SupportedSAFTypes.First())
-                If import.SetOptions(hostObject, selection) Then import.ExportData(hostObject, selection, file)
-            End If
-        End Using
+        If words(1) = "import" Then
+            import.ImportData(connect, file)
+        Else
+            ' The host's object of the type that the plug-in serves, e.g. CPReport.
+            Dim info = library.PluginTypes().First(Function(t) t.ClassName.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
+            Dim hostObject = connect.InitObject(info.SupportedSAFTypes.First())
+            If import.SetOptions(hostObject, selection) Then import.ExportData(hostObject, selection, file)
+        End If
         Return 0
     End Function
 
