@@ -18,7 +18,7 @@ Public Class SAFConnect
         SqliteFunction.RegisterFunction(GetType(SQLIsNull))
         mConnection = New SqliteConnection("Data Source=" & DatabaseFile)
         mConnection.Open()
-        If isNew Then ExecuteSQL(File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(SAFConnect).Assembly.Location), "Schema.sql")))
+        If isNew Then ExecuteSQL(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Schema.sql")))
     End Sub
 
     ''' <summary>
