@@ -1,6 +1,9 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.SAFPluginNET
 
+' The message language is global to the plug-in library, so tests that create plug-ins run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A new database in a folder of its own, opened by the stand-in host, with the owner company and
 ''' the settings rows; runs plug-ins as the host does and keeps the messages that they show.
