@@ -59,6 +59,7 @@ Public Class TestHost
     ''' <summary>Exports from the host object that the plug-in serves; gives the file's lines.</summary>
     Public Function Export(Name As String, Selection As Object) As String()
         Dim target = Path.Combine(Folder, "out.txt")
+        File.Delete(target)
         Dim hostObject = Connect.InitObject(If(Name = "CAExport", "CPReport", "DPInventoryB"))
         Dim p = Plugin(Name)
         If p.SetOptions(hostObject, Selection) Then p.ExportData(hostObject, Selection, target)
