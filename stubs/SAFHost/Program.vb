@@ -59,19 +59,19 @@ Module Program
         End If
 
         Dim name = words(2), file = words(3)
-        Dim import = library.CreatePlugin(name, language)
-        If import Is Nothing Then
+        Dim chosen = library.CreatePlugin(name, language)
+        If chosen Is Nothing Then
             Console.Error.WriteLine("No plug-in " & name)
             Return 2
         End If
-        import.Callback = New ConsoleCallback
+        chosen.Callback = New ConsoleCallback
         If words(1) = "import" Then
-            import.ImportData(connect, file)
+            chosen.ImportData(connect, file)
         Else
             ' The host's object of the type that the plug-in serves, e.g. CPReport.
             Dim info = library.PluginTypes().First(Function(t) t.ClassName.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
             Dim hostObject = connect.InitObject(info.SupportedSAFTypes.First())
-            If import.SetOptions(hostObject, selection) Then import.ExportData(hostObject, selection, file)
+            If chosen.SetOptions(hostObject, selection) Then chosen.ExportData(hostObject, selection, file)
         End If
         Return 0
     End Function
