@@ -62,7 +62,7 @@ End Sub
 ''' returns Nothing.
 ''' </summary>
 Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Object, ByVal FileName As String) As Object Implements ISAFImportExportNET.ExportData
-    Dim strFilter, strStep As String
+    Dim strFilter, strStep, strOldFilter As String
     Dim lngLine As Integer, iExportError As Boolean
     Dim objCA, objRS As ISAFObject
     Dim strEx As String, strItems As String
@@ -89,6 +89,9 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
             Exit Function
         End If
 
+        ' The caller's own filter, which Finish puts back.
+        strOldFilter = .Filter
+
         'Managing strings
         If Trim(FileName) <> "" Then
             ' Only paths containing a backslash get the extension; bare names are used as
@@ -111,7 +114,9 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                 ' When every item is selected, the object's current filter is reused instead
                 ' of a long ID list.
                 If (UBound(Selection) + 1) = SAFObject.Count Then
-                    strFilter = SAFObject.Filter
+                    ' The object's filter is on the reports, so it picks the reports whose rows
+                    ' are exported.
+                    If SAFObject.Filter <> "" Then strFilter = " AND P.IDCPReport IN (SELECT ID FROM CPReport WHERE " & SAFObject.Filter & ")"
                 Else
                     ReDim astrCols(0 To UBound(Selection))
                     For lngLine = LBound(Selection) To UBound(Selection)
@@ -135,7 +140,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                 ServFunctions.SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
             Else
                 With SAFObject
-                    ' This changes the caller's object; Finish resets the filter to "".
+                    ' This changes the caller's object; Finish puts its own filter back.
                     .Filter = Selection
 
                     Do While Not .EOF
@@ -144,8 +149,9 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                     Loop
                 End With
 
-                ' Mid drops the leading comma, e.g. ",5,9" becomes "5,9".
-                strFilter = " AND P.IDCPReport IN (" & Mid(strFilter, 2) & ")"
+                ' NULL comes before the leading comma, e.g. ",5,9" becomes "NULL,5,9", so a filter that
+                ' matches no report still gives a valid list.
+                strFilter = " AND P.IDCPReport IN (NULL" & strFilter & ")"
             End If
         End If
 
@@ -302,12 +308,16 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
 
         strEx = ""
 Finish:
-        ' Cleanup must run to the end even if one of its steps fails.
+        ' The runtime error's text is kept before GoTo -1 ends its handler, so that cleanup runs to
+        ' the end even if one of its steps fails.
+        Dim strErrText As String = Err.Description
+        On Error GoTo -1
         On Error Resume Next
 
-        ' Clears the filter applied from a string selection so the caller's object is not left
-        ' filtered.
-        .Filter = ""
+        ' Closes the output file that a runtime error while writing left open.
+        If Not (oFile Is Nothing) Then oFile.Close()
+        ' Puts back the caller's own filter, which a string selection replaced.
+        .Filter = strOldFilter
         objRS = Nothing
 
         If strEx = "" Then
@@ -325,12 +335,12 @@ Finish:
             ' keeping earlier entries.
             oFile = New IO.StreamWriter(Replace(FileName, ".txt", ".err"), True)
             oFile.Write(vbNewLine & "****** Errors " & Today() & " " & TimeOfDay() & " ******" & vbNewLine _
-                & strEx & vbNewLine & Err.Description)
+                & strEx & vbNewLine & strErrText)
             oFile.Close()
 
             If Not (mCallback Is Nothing) Then
                 mCallback.Notify(124, enuSAFNotifies.SAFNotify_Finished, " ", Nothing)
-                mCallback.MsgBox(124, strEx & vbNewLine & Err.Description, SAFMsgBoxStyle.SAFMsgBox_Error, "", "", 0)
+                mCallback.MsgBox(124, strEx & vbNewLine & strErrText, SAFMsgBoxStyle.SAFMsgBox_Error, "", "", 0)
             End If
         End If
 

@@ -94,8 +94,9 @@ Public Class CAImport
             strText = objS.ReadToEnd()
             objS.Close()
 
-            ' Rows are separated by CR LF. Each resulting element is treated as one row.
-            strFileRows = Split(strText, vbCrLf)
+            ' Rows are separated by CR LF, or by LF in a file that has no CR LF. Each resulting
+            ' element is treated as one row.
+            strFileRows = Split(strText, If(InStr(strText, vbCrLf) > 0, vbCrLf, vbLf))
 
             ' UBound counts the header, so a header plus 3 data rows gives 3 and a progress total
             ' of 4. The first STEPIT below accounts for the header.
@@ -214,8 +215,10 @@ Public Class CAImport
         strMsg = ""
 
 fail:
-        ' Success and failure both end here. Resume Next keeps an error while writing the log from
-        ' raising again.
+        ' Success and failure both end here. The runtime error's text is kept before GoTo -1 ends
+        ' its handler, so that Resume Next keeps an error while writing the log from raising again.
+        Dim strErrText As String = Err.Description
+        On Error GoTo -1
         On Error Resume Next
 
         Dim strFileErr As String
@@ -231,14 +234,13 @@ fail:
             ' reports from earlier runs are kept.
             strFileErr = Path.ChangeExtension(FileName, ".err")
             objErrFile = New StreamWriter(strFileErr, True)
-            ' Err.Description is empty when the jump came from a GoTo rather than from a runtime
-            ' error.
-            objErrFile.Write(vbCrLf & "****** Errors " & Today & " " & TimeOfDay & " ******" & vbCrLf & strMsg & vbCrLf & Err.Description)
+            ' strErrText is empty when the jump came from a GoTo rather than from a runtime error.
+            objErrFile.Write(vbCrLf & "****** Errors " & Today & " " & TimeOfDay & " ******" & vbCrLf & strMsg & vbCrLf & strErrText)
             objErrFile.Close()
 
             If Not mCallback Is Nothing Then
                 mCallback.Notify(124, enuSAFNotifies.NOTIFY_END, " ")
-                mCallback.MsgBox(124, strMsg & vbCrLf & Err.Description, SAFMsgBoxStyle.MSG_ERROR)
+                mCallback.MsgBox(124, strMsg & vbCrLf & strErrText, SAFMsgBoxStyle.MSG_ERROR)
             End If
         End If
 
@@ -278,12 +280,12 @@ fail:
         strSQLU = ""
         Dim lngIDFADB As Integer
 
-        ' A data row with more fields than the header runs past this array. SaveRecord has no
-        ' handler, so the error ends the whole import through ImportData's handler.
+        ' Values past the header's last column, such as trailing empty fields, have no name and
+        ' are not read.
         ReDim strFieldValues(UBound(mFieldNames))
 
         intRecPos = 1
-        While intRecPos <= Len(mFileRow)
+        While intRecPos <= Len(mFileRow) And intJ <= UBound(strFieldValues)
             intI = 0
 
             ' Two adjacent semicolons give an empty value, which is skipped later.
@@ -419,8 +421,15 @@ fail:
                         strSQLU = strSQLU & ", " & SQLDouble(strValues) & ", " & SQLDouble(strValues)
                     ElseIf strField = "Amount" Then
                         strValues = Replace(strValues, " ", "")
-                        strUpdateDetail = strUpdateDetail & ", " & strField & ", DepreciatedCost"
-                        strSQLU = strSQLU & ", " & SQLDouble(strValues) & ", " & SQLDouble(strValues)
+                        ' Amount fills DepreciatedCost too, unless the file has a DepreciatedCost
+                        ' column of its own.
+                        If Array.Exists(mFieldNames, Function(strName) Replace(Trim(strName), Chr(34), "") = "DepreciatedCost") Then
+                            strUpdateDetail = strUpdateDetail & ", " & strField
+                            strSQLU = strSQLU & ", " & SQLDouble(strValues)
+                        Else
+                            strUpdateDetail = strUpdateDetail & ", " & strField & ", DepreciatedCost"
+                            strSQLU = strSQLU & ", " & SQLDouble(strValues) & ", " & SQLDouble(strValues)
+                        End If
                     ElseIf strField = "DepreciationRate" Or strField = "BasicCost" Or strField = "DepreciatedCost" Then
                         strValues = Replace(strValues, " ", "")
                         strUpdateDetail = strUpdateDetail & ", " & strField
@@ -485,8 +494,8 @@ fail:
         Next
 
         If strCRAssets_Name <> "" Then
-            ' Mid from 3 removes the leading ", ". The results of this and the following
-            ' statements are not checked, so the row still returns "OK!".
+            ' Mid from 3 removes the leading ", ". The results of this and the unit update below
+            ' are not checked, so the row still returns "OK!".
             mSAFConnect.ExecuteSQL("UPDATE CRCapitalAssets SET " & Mid(strCRAssets_Name, 3) & " WHERE ID=" & CStr(lngIDFOKUS), SQLExecuteEnum.SQL_SILENT_ERROR)
         End If
         ' With fields CRCapitalAssets and Quantity, this gives INSERT INTO CADocRow (IDCADocument,
@@ -494,7 +503,10 @@ fail:
         ' assetID, qty, qty).
         strSQL = "INSERT INTO CADocRow (IDCADocument, DocName" & strUpdateDetail & ")" & vbCrLf & "VALUES (" & mIDCADocument & ", 'CDReceipts'" & strSQLU & ")"
 
-        mSAFConnect.ExecuteSQL(strSQL, SQLExecuteEnum.SQL_SILENT_ERROR)
+        ' A row that the database refuses raises an error, and fail reports the row.
+        strResult = ""
+        On Error GoTo fail
+        mSAFConnect.ExecuteSQL(strSQL)
 
         If lngIDFADB <> 0 Then
             ' This covers every row of the document, not just this one: any article referenced

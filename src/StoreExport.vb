@@ -53,6 +53,7 @@ Public Class StoreExport
     Public Function ExportData(SAFObject As ISAFObject, Selection As Object, FileName As String) As Object Implements ISAFImportExportNET.ExportData
         Dim ImpObject As ISAFObject
         Dim Filter As String = ""
+        Dim OldFilter As String
         Dim i As Integer
         Dim ValMess As String = ""
         Dim ArrSel() As String
@@ -74,6 +75,8 @@ Public Class StoreExport
         If ImpObject Is Nothing Then
             Exit Function
         End If
+        ' The caller's own filter, which Err_Export puts back.
+        OldFilter = ImpObject.Filter
 
         ' ".txt" is appended only to a path containing a backslash. Under Option Compare Text the
         ' check ignores case, so "A.TXT" is kept as is.
@@ -93,7 +96,9 @@ Public Class StoreExport
                 ' When the array covers as many items as the object holds, the object's own filter
                 ' is reused instead of listing every ID.
                 If UBound(Selection) + 1 = SAFObject.Count Then
-                    Filter = SAFObject.Filter
+                    ' The object's filter is on the inventories, so it picks the inventories whose
+                    ' rows are exported.
+                    If SAFObject.Filter <> "" Then Filter = " AND R.IDDPInventoryB IN (SELECT ID FROM DPInventoryB WHERE " & SAFObject.Filter & ")"
                 Else
                     ReDim ArrSel(UBound(Selection))
                     For i = LBound(Selection) To UBound(Selection)
@@ -115,7 +120,7 @@ Public Class StoreExport
                     SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
                 Else
                     ' Here the selection is a filter expression. It is applied to the caller's
-                    ' object, which Err_Export later resets.
+                    ' object, whose own filter Err_Export later puts back.
                     With ImpObject
                         .Filter = Selection
                         Do Until .EOF
@@ -123,8 +128,9 @@ Public Class StoreExport
                             .NextRec()
                         Loop
                     End With
-                    ' Mid drops the leading comma. For example, ",5,9" becomes "5,9".
-                    Filter = " AND R.IDDPInventoryB IN (" & Mid(Filter, 2) & ")"
+                    ' NULL comes before the leading comma. For example, ",5,9" becomes "NULL,5,9", so a
+                    ' filter that matches no inventory still gives a valid list.
+                    Filter = " AND R.IDDPInventoryB IN (NULL" & Filter & ")"
                 End If
             End If
         End If
@@ -207,10 +213,15 @@ Public Class StoreExport
         ValMess = ""
 
 Err_Export:
-        ' Errors during cleanup and logging are ignored, so the handler itself cannot fail.
+        ' The runtime error's text is kept before GoTo -1 ends its handler, so that errors during
+        ' cleanup and logging are ignored and the handler itself cannot fail.
+        Dim ErrText As String = Err.Description
+        On Error GoTo -1
         On Error Resume Next
-        ' Removes the filter that may have been applied to the caller's object above.
-        ImpObject.Filter = ""
+        ' Closes the export file that a runtime error while writing left open.
+        If Not objWriter Is Nothing Then objWriter.Close()
+        ' Puts back the caller's own filter, which a filter selection above replaced.
+        ImpObject.Filter = OldFilter
         DPInventoryB = Nothing
 
         If ValMess = "" Then
@@ -227,12 +238,12 @@ Err_Export:
             ' mode keeps earlier error blocks.
             objWriter = New System.IO.StreamWriter(Replace(FileName, ".txt", ".err"), True)
             With objWriter
-                .Write(vbCrLf & "****** Errors " & Today & " " & TimeOfDay & " ******" & vbCrLf & ValMess & vbCrLf & Err.Description)
+                .Write(vbCrLf & "****** Errors " & Today & " " & TimeOfDay & " ******" & vbCrLf & ValMess & vbCrLf & ErrText)
             End With
             objWriter.Close()
             If Not mCallback Is Nothing Then
                 mCallback.Notify(124, enuSAFNotifies.enumMsgEnd, " ", Nothing)
-                mCallback.MsgBox(124, ValMess & vbCrLf & Err.Description, SAFMsgBoxStyle.enumExclamation, "", "", 0)
+                mCallback.MsgBox(124, ValMess & vbCrLf & ErrText, SAFMsgBoxStyle.enumExclamation, "", "", 0)
             End If
         End If
 

@@ -67,12 +67,12 @@ Public Class StoreImport
         strRes = SStr(safStrings.str_ErrOpenFile)
 
         ' Option Compare Text makes this extension check case-insensitive. Other extensions end
-        ' with the open-file error.
+        ' with the open-file error. Rows end with CR LF, or with LF in a file that has no CR LF.
         If Right(FileName, 4) = ".txt" Or Right(FileName, 4) = ".csv" Then
             StrReader = New StreamReader(FileName, System.Text.Encoding.Default, True)
             strAll = StrReader.ReadToEnd
             StrReader.Close()
-            strFileContent = Split(strAll, vbCrLf)
+            strFileContent = Split(strAll, If(InStr(strAll, vbCrLf) > 0, vbCrLf, vbLf))
             UBr = UBound(strFileContent)
         Else
             GoTo L6
@@ -165,7 +165,10 @@ Public Class StoreImport
 ' This is the common exit. An empty strRes means success; anything else is appended to a .err file
 ' beside the input, with a timestamp and any pending runtime error text.
 L6:
-        ' Failures while reporting must not raise again from the error path.
+        ' The runtime error's text is kept before GoTo -1 ends its handler, so that failures while
+        ' reporting do not raise again from the error path.
+        Dim strErrText As String = Err.Description
+        On Error GoTo -1
         On Error Resume Next
         If strRes = "" Then
             If Not mCallback Is Nothing Then
@@ -175,11 +178,11 @@ L6:
         Else
             Dim mSWOut As StreamWriter
             mSWOut = New StreamWriter(Path.ChangeExtension(FileName, ".err"), True)
-            mSWOut.Write(vbCrLf & "****** Errors " & Today() & " " & TimeOfDay() & " ******" & vbCrLf & strRes & vbCrLf & Err.Description)
+            mSWOut.Write(vbCrLf & "****** Errors " & Today() & " " & TimeOfDay() & " ******" & vbCrLf & strRes & vbCrLf & strErrText)
             mSWOut.Close()
             If Not mCallback Is Nothing Then
                 mCallback.Notify(124, enuSAFNotifies.varText, " ")
-                mCallback.MsgBox(124, strRes & vbCrLf & Err.Description, vbExclamation)
+                mCallback.MsgBox(124, strRes & vbCrLf & strErrText, vbExclamation)
             End If
         End If
         oDocument = Nothing
@@ -224,11 +227,12 @@ L6:
         DotPos = 0
 
         ' FieldValues has one slot per header name. i starts at 0 because an Integer is
-        ' initialised to 0.
+        ' initialised to 0. Values past the header's last column, such as trailing empty fields,
+        ' have no name and are not read.
         ReDim FieldValues(UBound(mFieldNames))
 
         MemPos = 1
-        While MemPos <= Len(mFileRow)
+        While MemPos <= Len(mFileRow) And i <= UBound(FieldValues)
             DotPos = 0
             If Mid(mFileRow, MemPos, 1) = ";" Then
                 FieldValues(i) = ""
@@ -393,7 +397,10 @@ L6:
                     & "SELECT " & mIDDocument & ", A.ID, A.Name, A.IDGRUnit, A.ArticleType, " & RowNo & ListValues & vbCrLf _
                     & "FROM GRArticle A" & vbCrLf _
                     & "WHERE A.ID=" & lngGRArticleID
-        mSAFConnect.ExecuteSQL(ExecStr, 4)
+        ' A row that the database refuses raises an error, and L0 reports the row.
+        On Error GoTo L0
+        mSAFConnect.ExecuteSQL(ExecStr, 0)
+        On Error GoTo 0
 
         If Not strSerialNo = "" Then
             ' A reservation is only created when none exists yet for the same article, receiving

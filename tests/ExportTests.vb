@@ -59,6 +59,10 @@ Public Class ExportTests
             Assert.Contains(";" & SecondCode & ";", lines(1))
         Next
         Assert.Equal(3, host.Export(Name, New Integer() {1, 2}).Length)
+        ' Every item of a filtered object: the items that its filter keeps.
+        Dim filtered = host.Export(Name, New Integer() {2}, "ID>1")
+        Assert.Equal(2, filtered.Length)
+        Assert.Contains(";" & SecondCode & ";", filtered(1))
     End Sub
 
     <Theory>
@@ -70,6 +74,9 @@ Public Class ExportTests
         Assert.Null(host.Export(Name, Nothing))
         Assert.Contains("Document export error: ", host.ErrText(Path.Combine(host.Folder, "out.txt")))
         Assert.Equal("Document export error:", host.Messages.Last().Trim())
+        ' A file in a folder that is not there: its .err file can't be written either.
+        host.Plugin(Name).ExportData(host.Connect.InitObject("CPReport"), 1, Path.Combine(host.Folder, "missing", "out.txt"))
+        Assert.Contains("missing", host.Messages.Last())
 
         Assert.Equal(New String() {}, host.Export(Name, 1))
         Assert.Equal("Nothing to export!" & vbCrLf & "Article or department missing.", host.Messages.Last())

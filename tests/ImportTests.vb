@@ -7,14 +7,14 @@ Public Class ImportTests
         Dim host As New TestHost
         host.Sql("ALTER TABLE CRCapitalAssets ADD COLUMN U_Location TEXT", "INSERT INTO GRUnit (Code, Name) VALUES ('pcs', 'Pieces')")
         Dim errText = host.Import("CAImport", {
-            """CRCapitalAssets"";""CRCapitalAssets_Name"";""Description"";""AssetsAccount"";""GRUnit"";""GRDepartment"";""GRDepartment_Name"";""Quantity"";""Amount"";""DocDate"";""CRCapitalAssets.U_Location""",
-            """CA1"";""Lathe"";""Big """"red"""" lathe"";""1200"";""pcs"";""D;1"";""Dept; one"";1,5;1 000,50;16.12.26;""Hall A""",
+            """CRCapitalAssets"";""CRCapitalAssets_Name"";""Description"";""AssetsAccount"";""GRUnit"";""GRDepartment"";""GRDepartment_Name"";""Quantity"";""Amount"";""DocDate"";""CRCapitalAssets.U_Location"";""DepreciatedCost""",
+            """CA1"";""Lathe"";""Big """"red"""" lathe"";""1200"";""pcs"";""D;1"";""Dept; one"";1,5;1 000,50;16.12.26;""Hall A"";900",
             "",
-            """CA""""2"";"""";"""";"""";"""";"""";"""";2;10;;"""""})
+            """CA""""2"";"""";"""";"""";"""";"""";"""";2;10;;"""";10"})
         Assert.Equal("", errText)
         Assert.Equal({"Document imported successfully"}, host.Messages)
         Assert.Equal({"1|Own Co|Main St 1|1|1"}, host.Rows("SELECT ID, PartnerName, CompanyAddr, IDPartner, IDGRCompany FROM CDReceipts"))
-        Assert.Equal({"1|CDReceipts|1|1|1|2026-12-16|1.5|1.5|1000.5|1000.5", "1|CDReceipts|2||||2|2|10|10"},
+        Assert.Equal({"1|CDReceipts|1|1|1|2026-12-16|1.5|1.5|1000.5|900", "1|CDReceipts|2||||2|2|10|10"},
                      host.Rows("SELECT IDCADocument, DocName, IDCRCapitalAssets, IDGRUnit, IDReceiverDepartment, date(DocDate), Quantity, BaseQuantity, Amount, DepreciatedCost FROM CADocRow"))
         Assert.Equal({"CA1|Lathe|Big ""red"" lathe|1|1|Hall A", "CA""2|CA""2||||"}, host.Rows("SELECT Code, Name, Description, IDAssetsAccount, IDGRUnit, U_Location FROM CRCapitalAssets"))
         Assert.Equal({"1|pcs|Pieces"}, host.Rows("SELECT * FROM GRUnit"))
@@ -60,11 +60,18 @@ Public Class ImportTests
         Assert.Equal("Error on opening import file!", host.Messages.Last().Trim())
         Assert.Equal(New String() {}, host.Rows("SELECT ID FROM CDReceipts UNION SELECT ID FROM PDReceiptD"))
 
-        ' A data row with more fields than the header.
-        Dim errText = host.Import(Name, {header, """A1"";""S1"";""CA1"";1;2"})
+        ' A file in a folder that is not there: its .err file can't be written either.
+        host.Import(Name, Path.Combine(host.Folder, "missing", "in.txt"))
+        Assert.StartsWith("Error on opening import file!", host.Messages.Last())
+        Assert.Contains("missing", host.Messages.Last())
+
+        ' A row that the database refuses is reported; the next, with empty fields past the header, is imported.
+        host.Sql("CREATE TRIGGER A BEFORE INSERT ON CADocRow WHEN NEW.Quantity < 0 BEGIN SELECT RAISE(ABORT, 'below zero'); END",
+                 "CREATE TRIGGER B BEFORE INSERT ON DDStoreDRow WHEN NEW.Quantity < 0 BEGIN SELECT RAISE(ABORT, 'below zero'); END")
+        Dim errText = host.Import(Name, {header, """A1"";""S1"";""CA1"";-1", """A2"";""S2"";""CA2"";2;;"})
         Assert.Contains("Error on inserting record!", errText)
         Assert.StartsWith("Error on inserting record!", host.Messages.Last())
-        Assert.Equal(New String() {}, host.Rows("SELECT ID FROM CADocRow UNION SELECT ID FROM DDStoreDRow"))
+        Assert.Equal({"2"}, host.Rows("SELECT Quantity FROM CADocRow UNION SELECT Quantity FROM DDStoreDRow"))
         Assert.Equal(New String() {}, host.Rows("SELECT ID FROM SAFLog"))
 
         host.Sql("DELETE FROM SAFSettings WHERE Section='Owner'")

@@ -56,11 +56,11 @@ Public Class TestHost
         Return ErrText(FilePath)
     End Function
 
-    ''' <summary>Exports from the host object that the plug-in serves; gives the file's lines.</summary>
-    Public Function Export(Name As String, Selection As Object) As String()
+    ''' <summary>Exports from the host object that the plug-in serves, with its filter; gives the file's lines.</summary>
+    Public Function Export(Name As String, Selection As Object, Optional Filter As String = "") As String()
         Dim target = Path.Combine(Folder, "out.txt")
         File.Delete(target)
-        Dim hostObject = Connect.InitObject(If(Name = "CAExport", "CPReport", "DPInventoryB"))
+        Dim hostObject = Connect.InitObject(If(Name = "CAExport", "CPReport", "DPInventoryB"), , Filter)
         Dim p = Plugin(Name)
         If p.SetOptions(hostObject, Selection) Then p.ExportData(hostObject, Selection, target)
         If Not File.Exists(target) Then Return Nothing
