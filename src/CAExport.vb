@@ -35,7 +35,7 @@ End Property
 ''' <summary>
 ''' Seeds the parameters the host reads, including the default FileMask.
 ''' </summary>
-Private Sub Class_Initialize_Renamed()
+Private Sub Class_Initialize()
     mProperties = VB6Helper.VB6Helper.CreateParams
 
     ' Added default parameters
@@ -44,15 +44,15 @@ End Sub
 
 Public Sub New()
     MyBase.New()
-    Class_Initialize_Renamed()
+    Class_Initialize()
 End Sub
 
-Private Sub Class_Terminate_Renamed()
+Private Sub Class_Terminate()
     mProperties = Nothing
 End Sub
 
 Protected Overrides Sub Finalize()
-    Class_Terminate_Renamed()
+    Class_Terminate()
     MyBase.Finalize()
 End Sub
 

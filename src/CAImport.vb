@@ -50,15 +50,15 @@ Public Class CAImport
         End Set
     End Property
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         mProperties = CreateParams
     End Sub
 
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         mProperties = Nothing
     End Sub
 

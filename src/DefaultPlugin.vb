@@ -9,7 +9,7 @@ Imports Mellaria.SAF.SAFPluginNET
 Public Class DefaultPlugin
     Implements ISAFPluginNET
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         ' UI strings are loaded before any plugin is created, so SStr calls in the plugins find
         ' their texts.
         UIStrings.LoadSAFStrings()
@@ -17,7 +17,7 @@ Public Class DefaultPlugin
 
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
     ''' <summary>

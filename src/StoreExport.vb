@@ -31,7 +31,7 @@ Public Class StoreExport
         End Set
     End Property
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         mProperties = VB6Helper.VB6Helper.CreateParams
         ' The file mask is set once at construction, in the language that CreatePlugin set.
         SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.strStoreFileMask, "", "")
@@ -39,10 +39,10 @@ Public Class StoreExport
 
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         mProperties = Nothing
     End Sub
 

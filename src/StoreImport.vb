@@ -19,15 +19,15 @@ Public Class StoreImport
     Private mFieldNames() As String
     Private mIDDocument As Integer
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         mProperties = CreateParams()
     End Sub
 
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         mProperties = Nothing
     End Sub
 

@@ -1,7 +1,7 @@
 Option Compare Text
 
 Imports Mellaria.SAF.SAFTypeLibNET
-Module Globals_Renamed
+Module Globals
     ''' <summary>
     ''' Only GRCompany, GRArticle and GRPriceList return True. Case is ignored under Option Compare
     ''' Text.
