@@ -28,19 +28,19 @@ Public Class CAImport
     Private mFieldNames() As String
 
     '-- ISAFImportExportNET (C.A. Import) -----------------------------------------------------------------------
-    Private WriteOnly Property MsisISAFImportExportNET_Callback As ISAFCallback Implements SAFPluginNET.ISAFImportExportNET.Callback
+    Private WriteOnly Property ISAFImportExportNET_Callback As ISAFCallback Implements SAFPluginNET.ISAFImportExportNET.Callback
         Set
             mCallback = Value
         End Set
     End Property
 
-    Private ReadOnly Property MsisISAFImportExportNET_ImportFileMask As String Implements SAFPluginNET.ISAFImportExportNET.ImportFileMask
+    Private ReadOnly Property ISAFImportExportNET_ImportFileMask As String Implements SAFPluginNET.ISAFImportExportNET.ImportFileMask
         Get
             Return UIStrings.SStr(UIStrings.safStrings.strCAFileMask, "", "")
         End Get
     End Property
 
-    Private Property MsisISAFImportExportNET_Properties As ISAFParams Implements SAFPluginNET.ISAFImportExportNET.Properties
+    Private Property ISAFImportExportNET_Properties As ISAFParams Implements SAFPluginNET.ISAFImportExportNET.Properties
         Get
             Return mProperties
         End Get
@@ -62,7 +62,7 @@ Public Class CAImport
         mProperties = Nothing
     End Sub
 
-    Private Function MsisISAFImportExportNET_ImportData(SAFConnect As ISAFConnect, FileName As String) As Object Implements SAFPluginNET.ISAFImportExportNET.ImportData
+    Private Function ISAFImportExportNET_ImportData(SAFConnect As ISAFConnect, FileName As String) As Object Implements SAFPluginNET.ISAFImportExportNET.ImportData
         Dim intI As Integer
         Dim objS As StreamReader
         Dim strText As String
@@ -194,7 +194,6 @@ Public Class CAImport
         Next
 
         Dim objParamsFinish As ISAFParams
-        Dim objParamsQuery As ISAFParams
 
         objParamsFinish = mSAFConnect.Parent.newISAFParams
         ParamsValue(objParamsFinish, "ID", "1") = mIDCADocument
@@ -245,7 +244,6 @@ fail:
         End If
 
         objParamsFinish = Nothing
-        objParamsQuery = Nothing
         objCADoc = Nothing
 
         Err.Clear()
@@ -269,16 +267,16 @@ fail:
         Dim strSQLU As String
         Dim strResult As String
         Dim lngIDReg As Integer
-        Dim lngIDFOKUS As Integer
+        Dim lngIDAsset As Integer
         Dim strUpdateDetail As String
 
         strSQL = ""
         strField = ""
         strValues = ""
-        lngIDFOKUS = 0
+        lngIDAsset = 0
         strUpdateDetail = ""
         strSQLU = ""
-        Dim lngIDFADB As Integer
+        Dim lngIDUnit As Integer
 
         ' Values past the header's last column, such as trailing empty fields, have no name and
         ' are not read.
@@ -371,8 +369,8 @@ fail:
                     lngIDReg = GetRegisterID(strField, strValues, , False, strResult)
 
                     ' The asset ID is kept for the CRCapitalAssets update after the loop.
-                    If strField = "CRCapitalAssets" And lngIDReg <> 0 Then lngIDFOKUS = lngIDReg
-                    If strField = "GRUnit" And lngIDReg <> 0 Then lngIDFADB = lngIDReg
+                    If strField = "CRCapitalAssets" And lngIDReg <> 0 Then lngIDAsset = lngIDReg
+                    If strField = "GRUnit" And lngIDReg <> 0 Then lngIDUnit = lngIDReg
 
                     ' strUpdateDetail and strSQLU are built in parallel. Each column added here
                     ' must get exactly one value below, in the same order.
@@ -442,10 +440,10 @@ fail:
             End If
         Next
 
-        Dim strCRAssets_Name As String
+        Dim strAssetUpdate As String
         Dim objRecDetail As ISAFObject
 
-        strCRAssets_Name = ""
+        strAssetUpdate = ""
 
         ' "1=0" gives an empty recordset, used only for its field list in the U_ check below.
         objRecDetail = mSAFConnect.Parent.InitObject("CRCapitalAssets", "", "1=0", "", SAFRecordSetType.RECORDSET_CURSOR_STATIC)
@@ -469,9 +467,9 @@ fail:
                         If strField = "GRUnit" Then
                             ' isnull keeps a unit already set on the asset and fills one in only
                             ' when none is set.
-                            strCRAssets_Name = strCRAssets_Name & ", ID" & strField & "=isnull(ID" & strField & "," & CStr(lngIDReg) & ")"
+                            strAssetUpdate = strAssetUpdate & ", ID" & strField & "=isnull(ID" & strField & "," & lngIDReg & ")"
                         Else
-                            strCRAssets_Name = strCRAssets_Name & ", ID" & strField & "=" & CStr(lngIDReg)
+                            strAssetUpdate = strAssetUpdate & ", ID" & strField & "=" & lngIDReg
                         End If
                     End If
 
@@ -479,24 +477,24 @@ fail:
                     ' Descriptions of two characters or fewer are not written.
                     If Len(strValues) > 2 Then
                         strValues = Replace(strValues, Chr(34) & Chr(34), Chr(34))
-                        strCRAssets_Name = strCRAssets_Name & ", " & strField & "='" & Replace(strValues, "'", "''") & "'"
+                        strAssetUpdate = strAssetUpdate & ", " & strField & "='" & Replace(strValues, "'", "''") & "'"
                     End If
                 ElseIf Left(strField, 18) = "CRCapitalAssets.U_" Then
                     strField = Replace(strField, "CRCapitalAssets.", "")
                     If Len(strValues) > 2 Then
                         If objRecDetail.Fields.Exists(strField) Then
                             strValues = Replace(strValues, Chr(34) & Chr(34), Chr(34))
-                            strCRAssets_Name = strCRAssets_Name & ", " & strField & "='" & Replace(strValues, "'", "''") & "'"
+                            strAssetUpdate = strAssetUpdate & ", " & strField & "='" & Replace(strValues, "'", "''") & "'"
                         End If
                     End If
                 End If
             End If
         Next
 
-        If strCRAssets_Name <> "" Then
+        If strAssetUpdate <> "" Then
             ' Mid from 3 removes the leading ", ". The results of this and the unit update below
             ' are not checked, so the row still returns "OK!".
-            mSAFConnect.ExecuteSQL("UPDATE CRCapitalAssets SET " & Mid(strCRAssets_Name, 3) & " WHERE ID=" & CStr(lngIDFOKUS), SQLExecuteEnum.SQL_SILENT_ERROR)
+            mSAFConnect.ExecuteSQL("UPDATE CRCapitalAssets SET " & Mid(strAssetUpdate, 3) & " WHERE ID=" & lngIDAsset, SQLExecuteEnum.SQL_SILENT_ERROR)
         End If
         ' With fields CRCapitalAssets and Quantity, this gives INSERT INTO CADocRow (IDCADocument,
         ' DocName, IDCRCapitalAssets, Quantity, BaseQuantity) VALUES (docID, 'CDReceipts',
@@ -508,11 +506,11 @@ fail:
         On Error GoTo fail
         mSAFConnect.ExecuteSQL(strSQL)
 
-        If lngIDFADB <> 0 Then
+        If lngIDUnit <> 0 Then
             ' This covers every row of the document, not just this one: any article referenced
             ' there without a unit gets this unit.
             mSAFConnect.ExecuteSQL("update A" & vbCrLf & _
-                                   "set A.IDGRUnit=" & lngIDFADB & vbCrLf & _
+                                   "set A.IDGRUnit=" & lngIDUnit & vbCrLf & _
                                    "from CADocRow R, GRArticle A" & vbCrLf & _
                                    "where A.ID=R.IDReceiverArticle and R.IDCADocument=" & mIDCADocument & _
                                    " AND A.IDGRUnit IS NULL", SQLExecuteEnum.SQL_SILENT_ERROR)
