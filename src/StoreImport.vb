@@ -59,7 +59,7 @@ Public Class StoreImport
         Dim i, UBr As Integer
         Dim strErr, strRes, strErrF As String
 
-        On Error GoTo L6
+        On Error GoTo Finish
         mSAFConnect = SAFConnect
         If mSAFConnect Is Nothing Then Exit Function
         strErr = ""
@@ -75,7 +75,7 @@ Public Class StoreImport
             strFileContent = Split(strAll, If(InStr(strAll, vbCrLf) > 0, vbCrLf, vbLf))
             UBr = UBound(strFileContent)
         Else
-            GoTo L6
+            GoTo Finish
         End If
 
 
@@ -84,16 +84,16 @@ Public Class StoreImport
             mCallback.Notify(124, enuSAFNotifies.varAddit, "")
         End If
 
-        Dim AssignID As Integer
-        AssignID = mSAFConnect.GetOption(0, "Owner", "GRCompany")
+        Dim OwnerCompanyID As Integer
+        OwnerCompanyID = mSAFConnect.GetOption(0, "Owner", "GRCompany")
         ' 0 means no owner company is set. The import stops before any document is created.
-        If AssignID = 0 Then
+        If OwnerCompanyID = 0 Then
             strRes = mSAFConnect.Parent.Translate("Owner") & mSAFConnect.Parent.Translate("Err_MustBeAssign")
-            GoTo L6
+            GoTo Finish
         End If
 
         Dim objCompany As ISAFObject
-        objCompany = mSAFConnect.Parent.InitObject("SELECT Name, LocationAddr FROM GRCompany WHERE ID=" & AssignID)
+        objCompany = mSAFConnect.Parent.InitObject("SELECT Name, LocationAddr FROM GRCompany WHERE ID=" & OwnerCompanyID)
         Dim oDocument As ISAFObject
         ' The "0=1" filter opens an empty set, used only to add the new header.
         oDocument = mSAFConnect.Parent.InitObject("PDReceiptD", , "0=1", , SAFRecordSetType.wdSkipValuesRS)
@@ -102,8 +102,8 @@ Public Class StoreImport
             .Field("DocDate") = Today()
             .Field("DealDate") = Today()
             ' The owner company is used both as the partner and as the own company.
-            .Field("IDPartner") = AssignID
-            .Field("IDGRCompany") = AssignID
+            .Field("IDPartner") = OwnerCompanyID
+            .Field("IDGRCompany") = OwnerCompanyID
             .Field("PartnerName") = objCompany.Field("Name")
             .Field("PartnerAddr") = objCompany.Field("LocationAddr")
             .Field("CompanyName") = objCompany.Field("Name")
@@ -114,11 +114,8 @@ Public Class StoreImport
         ' ID 0 after Update means the header was not stored.
         If mIDDocument = 0 Then
             strRes = SStr(safStrings.str_ErrInsertHeader)
-            GoTo L6
+            GoTo Finish
         End If
-
-        Dim strErrMsg As String
-        strErrMsg = ""
 
         mFileRow = Trim(strFileContent(0))
         mFieldNames = Split(mFileRow, ";")
@@ -153,18 +150,17 @@ Public Class StoreImport
             oDocument.Execute("AfterUpdate", objParams, 0)
         Else
             strRes = strErrF
-            GoTo L6
+            GoTo Finish
         End If
 
         If mSAFConnect.GetAudit(0, "Document", "PDReceiptD", 0, 8) = 8 Then
             mSAFConnect.WriteLog(LogActionEnum.actInsert, "PDReceiptD", mIDDocument, "PDReceiptD created from: Balance export file", "", 0)
         End If
-        ' Clearing strRes is what marks success at L6.
-        strRes = strErrF
+        ' Clearing strRes is what marks success at Finish.
         strRes = ""
 ' This is the common exit. An empty strRes means success; anything else is appended to a .err file
 ' beside the input, with a timestamp and any pending runtime error text.
-L6:
+Finish:
         ' The runtime error's text is kept before GoTo -1 ends its handler, so that failures while
         ' reporting do not raise again from the error path.
         Dim strErrText As String = Err.Description
@@ -176,10 +172,10 @@ L6:
                 mCallback.MsgBox(124, SStr(safStrings.str_ImportOK))
             End If
         Else
-            Dim mSWOut As StreamWriter
-            mSWOut = New StreamWriter(Path.ChangeExtension(FileName, ".err"), True)
-            mSWOut.Write(vbCrLf & "****** Errors " & Today() & " " & TimeOfDay() & " ******" & vbCrLf & strRes & vbCrLf & strErrText)
-            mSWOut.Close()
+            Dim ErrFile As StreamWriter
+            ErrFile = New StreamWriter(Path.ChangeExtension(FileName, ".err"), True)
+            ErrFile.Write(vbCrLf & "****** Errors " & Today() & " " & TimeOfDay() & " ******" & vbCrLf & strRes & vbCrLf & strErrText)
+            ErrFile.Close()
             If Not mCallback Is Nothing Then
                 mCallback.Notify(124, enuSAFNotifies.varText, " ")
                 mCallback.MsgBox(124, strRes & vbCrLf & strErrText, vbExclamation)
@@ -203,7 +199,7 @@ L6:
 
         Dim DQuotes As Boolean
 
-        Dim GRArticleName As String
+        Dim RegisterName As String
         Dim QuantityType As String
         Dim strSerialNo As String
         Dim lngID As Integer
@@ -211,7 +207,7 @@ L6:
 
         Dim ListAdd As String
         Dim ListValues As String
-        Dim ss As String
+        Dim ArticleUpdate As String
 
         Dim ExecStr As String
 
@@ -221,7 +217,7 @@ L6:
         ListAdd = ""
         strSerialNo = ""
         ListValues = ""
-        ss = ""
+        ArticleUpdate = ""
 
         MemPos = 0
         DotPos = 0
@@ -279,7 +275,7 @@ L6:
         For i = 0 To UBound(mFieldNames)
             strField = IIf(Left(Trim(mFieldNames(i)), 1) = """" And Right(Trim(mFieldNames(i)), 1) = """", Mid(Trim(mFieldNames(i)), 2, Len(Trim(mFieldNames(i))) - 2), Trim(mFieldNames(i)))
             strtext = FieldValues(i)
-            GRArticleName = ""
+            RegisterName = ""
 
             ' Fields that are empty, or that hold only an empty quoted value, are skipped
             ' entirely.
@@ -291,7 +287,7 @@ L6:
                     For j = 0 To UBound(mFieldNames)
                         If mFieldNames(j) = strField & "_Name" Or mFieldNames(j) = """" & strField & "_Name""" Then
                             If FieldValues(j) <> """""" Then
-                                GRArticleName = Replace(FieldValues(j), """""", """")
+                                RegisterName = Replace(FieldValues(j), """""", """")
                             End If
                             Exit For
                         End If
@@ -308,7 +304,7 @@ L6:
                         End If
                     Next
 
-                    lngID = Me.GetRegisterID(strField, strtext, , False, GRArticleName, QuantityType)
+                    lngID = Me.GetRegisterID(strField, strtext, , False, RegisterName, QuantityType)
                     ' The rename comes after the lookup, so the DRStore register is searched,
                     ' while the column becomes IDReceiverStore and the message uses the
                     ' ReceiverStore caption.
@@ -319,7 +315,7 @@ L6:
                     If lngID = 0 Then
                         strRes = SStr(safStrings.str_ErrAdd) & " " & mSAFConnect.Parent.Translate(strField) _
                                     & ": " & strtext
-                        GoTo L0
+                        GoTo fail
                     End If
 
                     ' The article ID does not go into the column list. It is used in the WHERE of
@@ -357,7 +353,7 @@ L6:
         ' This is a second pass because the UPDATE needs lngGRArticleID, and the GRArticle column
         ' may come after the account or unit columns. Header names are trimmed and unquoted as in
         ' the first pass.
-        ss = ""
+        ArticleUpdate = ""
         For i = 0 To UBound(mFieldNames)
             strField = IIf(Left(Trim(mFieldNames(i)), 1) = """" And Right(Trim(mFieldNames(i)), 1) = """", Mid(Trim(mFieldNames(i)), 2, Len(Trim(mFieldNames(i))) - 2), Trim(mFieldNames(i)))
             strtext = FieldValues(i)
@@ -374,18 +370,18 @@ L6:
                         If strField = "GRUnit" Then
                             ' The unit is only filled in when the article has none, while accounts
                             ' always overwrite.
-                            ss = ss & ", ID" & strField & "=IIF(ISNULL(ID" & strField & ")," & lngID & ",ID" & strField & ")"
+                            ArticleUpdate = ArticleUpdate & ", ID" & strField & "=IIF(ISNULL(ID" & strField & ")," & lngID & ",ID" & strField & ")"
                         Else
-                            ss = ss & ", ID" & strField & "=" & lngID
+                            ArticleUpdate = ArticleUpdate & ", ID" & strField & "=" & lngID
                         End If
                     End If
                 End If
             End If
         Next
 
-        If Not ss = "" Then
+        If Not ArticleUpdate = "" Then
             ' Mid from 3 drops the leading ", ".
-            mSAFConnect.ExecuteSQL("UPDATE GRArticle SET " & Mid(ss, 3) & " WHERE ID=" & lngGRArticleID, 4)
+            mSAFConnect.ExecuteSQL("UPDATE GRArticle SET " & Mid(ArticleUpdate, 3) & " WHERE ID=" & lngGRArticleID, SQLExecuteEnum.SQL_SILENT_ERROR)
         End If
 
 
@@ -397,8 +393,8 @@ L6:
                     & "SELECT " & mIDDocument & ", A.ID, A.Name, A.IDGRUnit, A.ArticleType, " & RowNo & ListValues & vbCrLf _
                     & "FROM GRArticle A" & vbCrLf _
                     & "WHERE A.ID=" & lngGRArticleID
-        ' A row that the database refuses raises an error, and L0 reports the row.
-        On Error GoTo L0
+        ' A row that the database refuses raises an error, and fail reports the row.
+        On Error GoTo fail
         mSAFConnect.ExecuteSQL(ExecStr, 0)
         On Error GoTo 0
 
@@ -422,13 +418,13 @@ L6:
                             & "WHERE R.IDGDocument=" & mIDDocument & " AND R.IDGRArticle=" & lngGRArticleID & " AND R.SortNo=" & RowNo & vbCrLf _
                             & "   AND S.IDGRArticle=" & lngGRArticleID & " and S.IDDRStore=R.IDReceiverStore and S.SerialNo='" & Replace(strSerialNo, "'", "''") & "'"
 
-            mSAFConnect.ExecuteSQL(ExecStr, 4)
+            mSAFConnect.ExecuteSQL(ExecStr, SQLExecuteEnum.SQL_SILENT_ERROR)
 
         End If
 
         SaveRecord = "OK!"
         Exit Function
-L0:
+fail:
         If strRes = "" Then strRes = SStr(safStrings.str_ErrInsertRecord)
         SaveRecord = strRes
     End Function
@@ -446,7 +442,7 @@ L0:
                                    Optional ByVal QuantityType As String = "") As Integer
 
 
-        Dim objBI As ISAFObject
+        Dim objReg As ISAFObject
         Dim strField As String
         If FieldName = "" Then
             strField = "Code"
@@ -454,16 +450,16 @@ L0:
             strField = FieldName
         End If
 
-        On Error GoTo L0
+        On Error GoTo fail
 
-        objBI = mSAFConnect.Parent.InitObject("select ID from " & RegName & " where " & strField & "='" & Replace(FieldValue, "'", "''") & "'")
+        objReg = mSAFConnect.Parent.InitObject("select ID from " & RegName & " where " & strField & "='" & Replace(FieldValue, "'", "''") & "'")
 
-        If objBI.EOF Then
+        If objReg.EOF Then
             If NotAdd Then
                 GetRegisterID = 0
             Else
-                objBI = mSAFConnect.Parent.InitObject(RegName, , "0=1", , SAFRecordSetType.wdSkipValuesRS)
-                With objBI
+                objReg = mSAFConnect.Parent.InitObject(RegName, , "0=1", , SAFRecordSetType.wdSkipValuesRS)
+                With objReg
                     .AddNew()
                     .Field(strField) = FieldValue
                     ' Code is always set, so a lookup by another field also stores the value as
@@ -504,10 +500,10 @@ L0:
             End If
 
         Else
-            GetRegisterID = objBI.Field("ID")
+            GetRegisterID = objReg.Field("ID")
         End If
-L0:
-        objBI = Nothing
+fail:
+        objReg = Nothing
     End Function
 
     ''' <summary>
