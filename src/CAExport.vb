@@ -39,7 +39,7 @@ Private Sub Class_Initialize()
     mProperties = VB6Helper.VB6Helper.CreateParams
 
     ' Added default parameters
-    ServFunctions.SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(1, "", "")
+    ServFunctions.SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.strCAFileMask, "", "")
 End Sub
 
 Public Sub New()
@@ -62,8 +62,8 @@ End Sub
 ''' returns Nothing.
 ''' </summary>
 Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Object, ByVal FileName As String) As Object Implements ISAFImportExportNET.ExportData
-    Dim strFilter, strStep, strOldFilter As String
-    Dim lngLine As Integer, iExportError As Boolean
+    Dim strFilter, strFieldName, strOldFilter As String
+    Dim lngLine As Integer, blnNothingExported As Boolean
     Dim objCA, objRS As ISAFObject
     Dim strEx As String, strItems As String
     Dim oField As ISAFField, oFields As ISAFFields
@@ -160,7 +160,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
         With SAFObject.SAFConnect.Parent
             ' The "1=0" condition returns no rows; the object is opened only to list the asset
             ' fields.
-            objCA = .InitObject("CRCapitalAssets", "", "1=0", "", 4)
+            objCA = .InitObject("CRCapitalAssets", "", "1=0", "", SAFRecordSetType.RECORDSET_CURSOR_STATIC)
 
             oFields = objCA.Fields
 
@@ -169,14 +169,14 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
             ReDim astrCols(0 To 0)
 
             For Each oField In oFields
-                strStep = oField.Name
+                strFieldName = oField.Name
 
                 ' Fields prefixed "U_" are the user-defined asset fields, appended to the
                 ' query and exported after the fixed columns.
-                If Left(strStep, 2) = "U_" Then
-                    strItems = strItems & ", CA." & strStep
+                If Left(strFieldName, 2) = "U_" Then
+                    strItems = strItems & ", CA." & strFieldName
                     ReDim Preserve astrCols(0 To UBound(astrCols) + 1)
-                    astrCols(UBound(astrCols)) = strStep
+                    astrCols(UBound(astrCols)) = strFieldName
                 End If
             Next
 
@@ -214,7 +214,7 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
                 vbTab & "LEFT JOIN BRAccount CA2 ON CA2.ID=CA.IDAmortAccount" & vbNewLine & _
                 vbTab & "LEFT JOIN BRAccount CA3 ON CA3.ID=CA.IDRealExpenseAccount" & vbNewLine & _
                 vbTab & "LEFT JOIN BRAccount CA4 ON CA4.ID=CA.IDExpenseAccount" & vbNewLine & _
-                "WHERE 1=1" & strFilter, "", "", "", 1)
+                "WHERE 1=1" & strFilter, "", "", "", SAFRecordSetType.enumRSReadOnly)
         End With
 
         If Not (mCallback Is Nothing) Then
@@ -230,10 +230,10 @@ Public Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Obj
         oFile = New IO.StreamWriter(FileName, False, System.Text.Encoding.Default)
         oFile.NewLine = vbCrLf
         With objRS
-            ' An empty result leaves an empty file, clears strEx and sets iExportError, so
+            ' An empty result leaves an empty file, clears strEx and sets blnNothingExported, so
             ' Finish reports "nothing exported" rather than an error.
             If .EOF Then
-                iExportError = True
+                blnNothingExported = True
                 oFile.Close()
                 strEx = ""
                 GoTo Finish
@@ -323,11 +323,11 @@ Finish:
         If strEx = "" Then
             If Not (mCallback Is Nothing) Then
                 mCallback.Notify(124, enuSAFNotifies.SAFNotify_Finished, "", Nothing)
-                If iExportError Then
+                If blnNothingExported Then
                     mCallback.MsgBox(124, UIStrings.SStr(UIStrings.safStrings.str_ErrExportNothing) _
-                        & vbNewLine & UIStrings.SStr(UIStrings.safStrings.str_ErrArtDepMissing), 0, "", "", 0)
+                        & vbNewLine & UIStrings.SStr(UIStrings.safStrings.str_ErrArtDepMissing), SAFMsgBoxStyle.enumOKOnly, "", "", 0)
                 Else
-                    mCallback.MsgBox(124, UIStrings.SStr(UIStrings.safStrings.str_ExportOK), 0, "", "", 0)
+                    mCallback.MsgBox(124, UIStrings.SStr(UIStrings.safStrings.str_ExportOK), SAFMsgBoxStyle.enumOKOnly, "", "", 0)
                 End If
             End If
         Else

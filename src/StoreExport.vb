@@ -51,7 +51,6 @@ Public Class StoreExport
     ''' reported only through the callback and the .err file.
     ''' </summary>
     Public Function ExportData(SAFObject As ISAFObject, Selection As Object, FileName As String) As Object Implements ISAFImportExportNET.ExportData
-        Dim ImpObject As ISAFObject
         Dim Filter As String = ""
         Dim OldFilter As String
         Dim i As Integer
@@ -71,12 +70,11 @@ Public Class StoreExport
         ' non-empty value as failure.
         ValMess = UIStrings.SStr(UIStrings.safStrings.str_ErrDataError)
 
-        ImpObject = SAFObject
-        If ImpObject Is Nothing Then
+        If SAFObject Is Nothing Then
             Exit Function
         End If
         ' The caller's own filter, which Err_Export puts back.
-        OldFilter = ImpObject.Filter
+        OldFilter = SAFObject.Filter
 
         ' ".txt" is appended only to a path containing a backslash. Under Option Compare Text the
         ' check ignores case, so "A.TXT" is kept as is.
@@ -121,7 +119,7 @@ Public Class StoreExport
                 Else
                     ' Here the selection is a filter expression. It is applied to the caller's
                     ' object, whose own filter Err_Export later puts back.
-                    With ImpObject
+                    With SAFObject
                         .Filter = Selection
                         Do Until .EOF
                             Filter = Filter & "," & .Field("ID")
@@ -221,7 +219,7 @@ Err_Export:
         ' Closes the export file that a runtime error while writing left open.
         If Not objWriter Is Nothing Then objWriter.Close()
         ' Puts back the caller's own filter, which a filter selection above replaced.
-        ImpObject.Filter = OldFilter
+        SAFObject.Filter = OldFilter
         DPInventoryB = Nothing
 
         If ValMess = "" Then
